@@ -1,0 +1,146 @@
+Imports System.IO
+Imports System.Text
+Imports Npgsql
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' What the tests share: the throwaway PostgreSQL that tests/run.sh starts on 127.0.0.1, a
+''' database of each test's own, frmMain made and shown as the program makes it, a timer that
+''' closes the program's message boxes, and the removal of the files that the program writes.
+''' </summary>
+Public MustInherit Class FormTestBase
+    Implements IDisposable
+
+    Protected Const Host As String = "127.0.0.1"
+    Protected Shared ReadOnly Port As String = If(Environment.GetEnvironmentVariable("LORVITIA_TEST_PORT"), "5432")
+    Protected Shared ReadOnly User As String = If(Environment.GetEnvironmentVariable("LORVITIA_TEST_USER"), "postgres")
+    Protected Shared ReadOnly Password As String = If(Environment.GetEnvironmentVariable("LORVITIA_TEST_PASSWORD"), "")
+    Protected Shared ReadOnly AppPath As String = basFile.pGetAppPath()
+    Protected Shared ReadOnly ShiftJis As Encoding = Encoding.GetEncoding("Shift-JIS")
+    Protected ReadOnly DbName As String = "lorvitia_" & Guid.NewGuid().ToString("N").Substring(0, 12)
+    ''' <summary>The captions of the message boxes that the timer closed.</summary>
+    Protected ReadOnly Dialogs As New List(Of String)
+    Private ReadOnly mForms As New List(Of frmMain)
+    Private WithEvents mTimer As Timer
+
+    Protected Sub New()
+        CleanFiles()
+        Sql("postgres", "CREATE DATABASE " & DbName)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each objForm In mForms
+            objForm.Dispose()
+        Next
+        mTimer?.Dispose()
+        NpgsqlConnection.ClearAllPools()
+        Sql("postgres", "DROP DATABASE " & DbName & " WITH (FORCE)")
+        CleanFiles()
+    End Sub
+
+    Private Shared Sub CleanFiles()
+        For Each strFolder In {"Setting", "log"}
+            If Directory.Exists(Path.Combine(AppPath, strFolder)) Then Directory.Delete(Path.Combine(AppPath, strFolder), True)
+        Next
+        For Each strPattern In {"_bat*", "_SQL*"}
+            For Each strFile In Directory.GetFiles(AppPath, strPattern)
+                File.Delete(strFile)
+            Next
+        Next
+        File.Delete(DbListFile)
+    End Sub
+
+    Protected Shared ReadOnly Property DbListFile As String
+        Get
+            Return Path.Combine(basPostgreSQL.pGetFolderSettingPostgreSQL(), basPostgreSQL.pFILE_DB_LIST)
+        End Get
+    End Property
+
+    ''' <summary>Runs one statement on the database and gives the first value it returns.</summary>
+    Protected Shared Function Sql(strDb As String, strSql As String, ParamArray objValues() As Object) As Object
+        Dim objBuilder As New NpgsqlConnectionStringBuilder With {
+            .Host = Host, .Port = CInt(Port), .Username = User, .Password = Password, .Database = strDb, .Pooling = False}
+        Using objConn As New NpgsqlConnection(objBuilder.ConnectionString)
+            objConn.Open()
+            Using objCmd As New NpgsqlCommand(strSql, objConn)
+                For intNum = 0 To objValues.Length - 1
+                    objCmd.Parameters.AddWithValue("p" & intNum, objValues(intNum))
+                Next
+                Return objCmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    Protected Function Sql(strSql As String, ParamArray objValues() As Object) As Object
+        Return Sql(DbName, strSql, objValues)
+    End Function
+
+    ''' <summary>frmMain, made and shown as the program makes it.</summary>
+    Protected Function OpenForm() As frmMain
+        If mTimer Is Nothing Then
+            mTimer = New Timer With {.Interval = 100}
+            mTimer.Start()
+        End If
+        Dim objForm As New frmMain()
+        mForms.Add(objForm)
+        objForm.Show()
+        Pump()
+        Return objForm
+    End Function
+
+    Private Sub mTimer_Tick(sender As Object, e As EventArgs) Handles mTimer.Tick
+        For Each objForm In Application.OpenForms.Cast(Of Form).ToList()
+            If TypeOf objForm IsNot frmMain AndAlso objForm.Visible Then
+                Dialogs.Add(objForm.Text)
+                objForm.DialogResult = DialogResult.OK
+            End If
+        Next
+    End Sub
+
+    Protected Shared Sub Pump()
+        For intNum = 1 To 10
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Next
+    End Sub
+
+    Protected Shared Sub Click(objButton As Button)
+        objButton.PerformClick()
+        Pump()
+    End Sub
+
+    ''' <summary>Types a connection into the boxes, and clicks 接続.</summary>
+    Protected Sub Connect(objForm As frmMain, Optional strHost As String = Host)
+        objForm.txtNpgSQLHostName.Text = strHost
+        objForm.txtNpgSQLPort.Text = Port
+        objForm.txtNpgSQLUserName.Text = User
+        objForm.txtNpgSQLPassword.Text = Password
+        objForm.txtNpgSQLDbName.Text = DbName
+        Click(objForm.cmdPostgreSQLConnect)
+    End Sub
+
+    ''' <summary>Connects to the empty database and creates the three objects through 作成.</summary>
+    Protected Sub ConnectAndCreateObjects(objForm As frmMain)
+        Connect(objForm)
+        Click(objForm.cmd01)
+        Click(objForm.cmd02)
+        Click(objForm.cmd03)
+    End Sub
+
+    ''' <summary>Records a snapshot row of a table in _HIS_PG_STAT_ALL_TABLES, intDaysAgo days back.</summary>
+    Protected Sub AddSnapshot(intDaysAgo As Integer, strTable As String, dblMegaBytes As Double)
+        Sql("INSERT INTO _his_pg_stat_all_tables (his_ymd, relid, schemaname, table_name, n_live_tup, total_size)" &
+            " VALUES (current_date - @p0, @p1::regclass::oid, 'public', @p1, 0, @p2)",
+            intDaysAgo, strTable, CLng(dblMegaBytes * 1048576))
+    End Sub
+
+    Protected Shared Function LogLines(objForm As frmMain) As List(Of String)
+        Return objForm.lstLog.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToList()
+    End Function
+
+    Protected Shared Function ReadAppFile(strName As String) As String
+        Return File.ReadAllText(Path.Combine(AppPath, strName), ShiftJis)
+    End Function
+
+End Class

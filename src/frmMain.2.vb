@@ -499,6 +499,15 @@ cmdPostgreSQLConnect_Click_exit:
         Call cmdPostgreSQLConnect_Click(sender, e)
 
     End Sub
+
+    Private Sub lstLog_DrawItem(sender As Object, e As DrawItemEventArgs) Handles lstLog.DrawItem
+        If e.Index < 0 Then
+            Exit Sub
+        End If
+        e.DrawBackground()
+        TextRenderer.DrawText(e.Graphics, lstLog.Items(e.Index).ToString, e.Font, e.Bounds, e.ForeColor, TextFormatFlags.Left)
+        e.DrawFocusRectangle()
+    End Sub
 #End Region  'デバックボックスを閉じる 
 
 #Region " チェックボックスクリック---処理 "

@@ -52,4 +52,27 @@ Public Class JobTests
         Assert.Equal("t_big", objForm.objGrid(2, 0).Value)
     End Sub
 
+    <Fact>
+    Public Sub ConnectMistakes_AreLoggedAndConnectNothing()
+        Dim objForm = OpenForm()
+        Connect(objForm, "")
+        Connect(objForm, "localhost")
+        Assert.Equal({"     [ERROR] : Host Name.が未設定です.", "     [ERROR] : Host Name.がIPAddressとして正しくありません."}, LogLines(objForm))
+        Assert.Equal(2, Dialogs.Count)
+        Assert.False(objForm.panTableInfo.Enabled)
+        Assert.True(objForm.panPostgreSQL.Enabled)
+
+        ' lstLog is drawn by its owner: the entry's text must reach the screen.
+        Dim objList = objForm.lstLog
+        Using objBitmap As New Bitmap(objList.Width, objList.Height)
+            objList.DrawToBitmap(objBitmap, New Rectangle(Point.Empty, objList.Size))
+            Dim objRow = objList.GetItemRectangle(0)
+            Dim objColors As New HashSet(Of Integer)
+            For intX = objRow.Left + 2 To objRow.Right - 3
+                objColors.Add(objBitmap.GetPixel(intX, objRow.Top + objRow.Height \ 2).ToArgb())
+            Next
+            Assert.True(objColors.Count > 2, "the log entry is not drawn")
+        End Using
+    End Sub
+
 End Class

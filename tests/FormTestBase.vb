@@ -135,6 +135,80 @@ Public MustInherit Class FormTestBase
             intDaysAgo, strTable, CLng(dblMegaBytes * 1048576))
     End Sub
 
+    ''' <summary>Raises a control's protected event method, as a click of the mouse would.</summary>
+    Protected Shared Sub Raise(objControl As Control, strMethod As String, objArgs As EventArgs)
+        objControl.GetType().GetMethod(strMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance,
+                                       Nothing, {objArgs.GetType()}, Nothing).Invoke(objControl, {objArgs})
+        Pump()
+    End Sub
+
+    Protected Shared Sub ClickCheckCell(objForm As frmMain, intRow As Integer)
+        objForm.objGrid.CurrentCell = objForm.objGrid(0, intRow)
+        Raise(objForm.objGrid, "OnCellClick", New DataGridViewCellEventArgs(0, intRow))
+    End Sub
+
+    ''' <summary>The grid's row of a table, or of an index in index mode.</summary>
+    Protected Shared Function GridRow(objForm As frmMain, strName As String) As DataGridViewRow
+        Return objForm.objGrid.Rows.Cast(Of DataGridViewRow).Single(
+            Function(r) strName.Equals(r.Cells(If(objForm.chkModeIndex.Checked, 3, 2)).Value))
+    End Function
+
+    ''' <summary>
+    ''' Makes the history of the table view: t_grow grew 150 MB, t_small 10 MB, and the partition
+    ''' of the current month of plog 500 MB, from yesterday to today; then connects.
+    ''' </summary>
+    Protected Function OpenTableView() As frmMain
+        Dim objForm = OpenForm()
+        ConnectAndCreateObjects(objForm)
+        Sql("CREATE TABLE t_grow (id int); CREATE TABLE t_small (id int);" &
+            " CREATE TABLE plog (d date) PARTITION BY RANGE (d);" &
+            " CREATE TABLE " & CurrentPartition & " PARTITION OF plog FOR VALUES FROM (MINVALUE) TO (MAXVALUE)")
+        AddSnapshot(1, "t_grow", 100)
+        AddSnapshot(0, "t_grow", 250)
+        AddSnapshot(1, "t_small", 10)
+        AddSnapshot(0, "t_small", 20)
+        AddSnapshot(1, CurrentPartition, 0)
+        AddSnapshot(0, CurrentPartition, 500)
+        Click(objForm.cmdSearch)
+        Return objForm
+    End Function
+
+    ''' <summary>
+    ''' Makes the history of the index view: func_HIS_INDEX_SIZE() ran yesterday and today,
+    ''' t_idx_pkey grew to 200 MB, and gone_idx no longer exists; then shows MODE : REINDEX.
+    ''' </summary>
+    Protected Function OpenIndexView() As frmMain
+        Dim objForm = OpenForm()
+        ConnectAndCreateObjects(objForm)
+        Sql("CREATE TABLE t_idx (id int PRIMARY KEY)")
+        Sql("SELECT func_HIS_INDEX_SIZE()")
+        Sql("UPDATE _his_index_size SET his_ymd = current_date - 1")
+        Sql("SELECT func_HIS_INDEX_SIZE()")
+        Sql("UPDATE _his_index_size SET size_bytes = @p0 WHERE his_ymd = current_date AND index_name = 't_idx_pkey'", 200L * 1048576)
+        Sql("INSERT INTO _his_index_size VALUES (current_date - 1, 't_idx', 'gone_idx', 0), (current_date, 't_idx', 'gone_idx', 0)")
+        objForm.chkModeIndex.Checked = True
+        Pump()
+        Return objForm
+    End Function
+
+    ''' <summary>Runs lorviTia.exe with the arguments, as Windows or Mono starts it, until it closes.</summary>
+    Protected Shared Sub RunProgram(ParamArray strArgs() As String)
+        Dim strExe As String = Path.Combine(AppPath, "lorviTia.exe")
+        Dim objStart = If(Type.GetType("Mono.Runtime") Is Nothing,
+                          New ProcessStartInfo(strExe, String.Join(" ", strArgs)),
+                          New ProcessStartInfo("mono", """" & strExe & """ " & String.Join(" ", strArgs)))
+        objStart.UseShellExecute = False
+        Using objProcess = Process.Start(objStart)
+            Assert.True(objProcess.WaitForExit(60000), "lorviTia.exe did not close")
+        End Using
+    End Sub
+
+    Protected Shared ReadOnly Property CurrentPartition As String
+        Get
+            Return "plog_" & Now.ToString("yyyyMM") & "01"
+        End Get
+    End Property
+
     Protected Shared Function LogLines(objForm As frmMain) As List(Of String)
         Return objForm.lstLog.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToList()
     End Function

@@ -48,8 +48,8 @@ Public Class JobTests
         Click(objForm.cmdPostgreSQLConnect)
         Assert.Equal({"OK", "OK", "OK"}, {objForm.lbl01.Text, objForm.lbl02.Text, objForm.lbl03.Text})
         Assert.False(objForm.panPostgreSQL.Enabled)
-        Assert.Equal(1, objForm.objGrid.RowCount)
         Assert.Equal("t_big", objForm.objGrid(2, 0).Value)
+        Assert.Equal("1 ", objForm.txtRowsCount.Text)
     End Sub
 
     <Fact>
@@ -73,6 +73,237 @@ Public Class JobTests
             Next
             Assert.True(objColors.Count > 2, "the log entry is not drawn")
         End Using
+    End Sub
+
+
+    <Fact>
+    Public Sub Clear_EmptiesTheBoxesAndResetsThePort()
+        Dim objForm = OpenForm()
+        objForm.txtNpgSQLHostName.Text = Host
+        objForm.txtNpgSQLPort.Text = "6543"
+        objForm.txtNpgSQLUserName.Text = User
+        objForm.txtNpgSQLPassword.Text = "x"
+        objForm.txtNpgSQLDbName.Text = DbName
+        Click(objForm.cmdPostgreSQLClear)
+        Assert.Equal({"", "5432", "", "", ""}, {objForm.txtNpgSQLHostName.Text, objForm.txtNpgSQLPort.Text,
+                     objForm.txtNpgSQLUserName.Text, objForm.txtNpgSQLPassword.Text, objForm.txtNpgSQLDbName.Text})
+    End Sub
+
+    <Fact>
+    Public Sub SavedConnections_AreListedAndConnectOnDoubleClick()
+        Dim objForm = OpenForm()
+        ConnectAndCreateObjects(objForm)
+        Click(objForm.cmdDisConnect)
+        Click(objForm.cmdPostgreSQLClear)
+        Click(objForm.cmdPostgreSQLOpenDBlist)
+        Assert.True(objForm.lstDbList.Visible)
+        Dim strEntry As String = objForm.lstDbList.Items.Cast(Of String).Single()
+        Assert.Equal({Host, DbName, User, Password, Port}, strEntry.Split(vbTab).Select(Function(f) f.Trim()))
+
+        objForm.lstDbList.SelectedIndex = 0
+        Raise(objForm.lstDbList, "OnDoubleClick", EventArgs.Empty)
+        Assert.Equal(DbName, objForm.txtNpgSQLDbName.Text)
+        Assert.Equal(Password, objForm.txtNpgSQLPassword.Text)
+        Assert.False(objForm.lstDbList.Visible)
+        Assert.False(objForm.panPostgreSQL.Enabled)
+        Assert.Equal("OK", objForm.lbl01.Text)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsPanel_CreatesTheHistoryTablesAndTheFunction()
+        Dim objForm = OpenForm()
+        ConnectAndCreateObjects(objForm)
+        Assert.Equal({"OK", "OK", "OK"}, {objForm.lbl01.Text, objForm.lbl02.Text, objForm.lbl03.Text})
+        Assert.Equal(2L, Sql("SELECT count(*) FROM pg_tables WHERE tablename IN ('_his_index_size', '_his_pg_stat_all_tables')"))
+        Assert.Equal(1L, Sql("SELECT count(*) FROM pg_proc WHERE proname = 'func_his_index_size'"))
+        Dialogs.Clear()
+
+        Click(objForm.cmd01)
+        Assert.Equal("None", objForm.lbl01.Text)
+        Assert.Single(Dialogs)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsPanel_WritesTheTaskBatchFiles()
+        Dim objForm = OpenForm()
+        ConnectAndCreateObjects(objForm)
+        Dim strSuffix As String = "_" & User & "-" & DbName & ".bat"
+        Click(objForm.cmd04)
+        Click(objForm.cmd05)
+        Assert.Equal({"OK", "OK"}, {objForm.lbl04.Text, objForm.lbl05.Text})
+        Assert.Contains("-c ""Select func_HIS_INDEX_SIZE();""", ReadAppFile("_batTask_HisIndexSize" & strSuffix & ".txt"))
+        Assert.Contains("-f .\_SQLInSert_HIS_PG_STAT_ALL_TABLES.sql", ReadAppFile("_batTask_HisPGStat" & strSuffix & ".txt"))
+
+        Sql("CREATE TABLE t_data (id int)")
+        Dim objStart As New ProcessStartInfo("psql", String.Join(" ", "-q", "-h", Host, "-p", Port, "-U", User, "-d", DbName,
+                                             "-f", Path.Combine(AppPath, "_SQLInSert_HIS_PG_STAT_ALL_TABLES.sql"))) With {
+            .UseShellExecute = False}
+        objStart.EnvironmentVariables("PGPASSWORD") = Password
+        Process.Start(objStart).WaitForExit()
+        Assert.Equal(1L, Sql("SELECT count(*) FROM _his_pg_stat_all_tables WHERE his_ymd = current_date AND table_name = 't_data'"))
+
+        ' A .bat of the same name is already there: the task file is not written again.
+        File.Delete(Path.Combine(AppPath, "_batTask_HisIndexSize" & strSuffix & ".txt"))
+        File.WriteAllText(Path.Combine(AppPath, "_batTask_HisIndexSize" & strSuffix), "")
+        Dialogs.Clear()
+        Click(objForm.cmd04)
+        Assert.Single(Dialogs)
+        Assert.False(File.Exists(Path.Combine(AppPath, "_batTask_HisIndexSize" & strSuffix & ".txt")))
+    End Sub
+
+    <Fact>
+    Public Sub TableView_ShowsTheNewestSnapshotAgainstThePrevious()
+        Dim objForm = OpenTableView()
+        Assert.Equal("3 ", objForm.txtRowsCount.Text)
+        Assert.Equal("1 ", objForm.txtCheckNum.Text)
+        Dim objGrow = GridRow(objForm, "t_grow")
+        Assert.Equal({"✓", Now.ToString("yyyy/MM/dd"), 250.0, 100.0, 150.0},
+                     {objGrow.Cells(0).Value, objGrow.Cells(1).Value, objGrow.Cells(5).Value, objGrow.Cells(6).Value, objGrow.Cells(7).Value})
+        Dim objSmall = GridRow(objForm, "t_small")
+        Assert.Equal("", objSmall.Cells(0).Value)
+        Dim objPartition = GridRow(objForm, CurrentPartition)
+        Assert.Equal("-", objPartition.Cells(0).Value)
+        Assert.Equal(Now.ToString("yyyyMM") & "01", objPartition.Cells(4).Value)
+
+        ' A table that no longer exists is marked "-" too.
+        Sql("DROP TABLE t_grow")
+        Click(objForm.cmdSearch)
+        Assert.Equal("-", GridRow(objForm, "t_grow").Cells(0).Value)
+        Assert.Equal("0 ", objForm.txtCheckNum.Text)
+    End Sub
+
+    <Fact>
+    Public Sub IndexView_ShowsTheNewestIndexSizesAgainstThePrevious()
+        Dim objForm = OpenIndexView()
+        Assert.Equal("4 ", objForm.txtRowsCount.Text)
+        Assert.Equal("1 ", objForm.txtCheckNum.Text)
+        Dim objIndex = GridRow(objForm, "t_idx_pkey")
+        Assert.Equal({"✓", "t_idx", 200.0}, {objIndex.Cells(0).Value, objIndex.Cells(2).Value, objIndex.Cells(5).Value})
+        Assert.True(objForm.objGrid.Columns(3).Visible)
+        Assert.Equal("-", GridRow(objForm, "gone_idx").Cells(0).Value)
+    End Sub
+
+    <Fact>
+    Public Sub CheckMarks_ToggleAndFollowTheButtons()
+        Dim objForm = OpenTableView()
+        Dim intSmall = GridRow(objForm, "t_small").Index
+        ClickCheckCell(objForm, intSmall)
+        Assert.Equal("✓", objForm.objGrid(0, intSmall).Value)
+        Assert.Equal("2 ", objForm.txtCheckNum.Text)
+        ClickCheckCell(objForm, intSmall)
+        Assert.Equal("", objForm.objGrid(0, intSmall).Value)
+        Assert.Equal("1 ", objForm.txtCheckNum.Text)
+        ClickCheckCell(objForm, GridRow(objForm, CurrentPartition).Index)
+        Assert.Equal("1 ", objForm.txtCheckNum.Text)
+
+        objForm.chkAll_VACUUM.Checked = True
+        Assert.Equal({"✓", "✓", "-"}, {"t_grow", "t_small", CurrentPartition}.Select(Function(t) GridRow(objForm, t).Cells(0).Value))
+        Assert.Equal("2 ", objForm.txtCheckNum.Text)
+        Click(objForm.cmdUnCheckAll)
+        Assert.Equal("", GridRow(objForm, "t_small").Cells(0).Value)
+        Assert.Equal("1 ", objForm.txtCheckNum.Text)
+
+        ' The counter is read back with its thousands separator.
+        objForm.txtCheckNum.Text = (1234).ToString("#,0") & " "
+        ClickCheckCell(objForm, intSmall)
+        Assert.Equal("1235 ", objForm.txtCheckNum.Text)
+    End Sub
+
+    <Fact>
+    Public Sub VacuumBatchFile_HasALineForEachCheckedTable()
+        Dim objForm = OpenTableView()
+        ClickCheckCell(objForm, GridRow(objForm, "t_small").Index)
+        Click(objForm.cmdCreateBATfileVACUUM)
+        Dim strBat = ReadAppFile("_batVACUUM_Start.bat")
+        Assert.Contains("-c ""VACUUM t_grow""", strBat)
+        Assert.Contains("-c ""VACUUM t_small""", strBat)
+        Assert.DoesNotContain(CurrentPartition & """", strBat)
+        Assert.Contains("SET DB_NAME=" & DbName, strBat)
+
+        objForm.chkPara.Checked = True
+        objForm.chkAddDbName.Checked = True
+        Click(objForm.cmdCreateBATfileVACUUM)
+        Assert.Contains("-c ""VACUUM (VERBOSE, ANALYZE) t_grow""", ReadAppFile("_batVACUUM_Start_" & DbName & ".bat"))
+
+        Click(objForm.cmdUnCheckAll)
+        ClickCheckCell(objForm, GridRow(objForm, "t_grow").Index)
+        Dialogs.Clear()
+        Click(objForm.cmdCreateBATfileVACUUM)
+        strBat = ReadAppFile("_batVACUUM_Start_" & DbName & ".bat")
+        Assert.DoesNotContain("-c ""VACUUM", strBat)
+        Assert.Contains("ECHO VACUUM.対象のテーブルはありませんでした.", strBat)
+        Assert.Single(Dialogs)
+    End Sub
+
+    <Fact>
+    Public Sub ReindexBatchFile_HasALineForEachCheckedIndex()
+        Dim objForm = OpenIndexView()
+        Click(objForm.cmdCreateBATfileINDEX)
+        Dim strBat = ReadAppFile("_batReINDEX_Start.bat")
+        Assert.Contains("-c ""REINDEX INDEX t_idx_pkey""", strBat)
+        Assert.DoesNotContain("gone_idx""", strBat)
+    End Sub
+
+    <Fact>
+    Public Sub AppBatchFiles_CallTheProgramThenItsBatchFile()
+        Dim objForm = OpenForm()
+        ConnectAndCreateObjects(objForm)
+        Click(objForm.cmdAppBatVACUUM)
+        Dim strBat = ReadAppFile("_batVACUUM_CreateBatFile.bat")
+        Assert.Contains("CALL %PATH_APP%\lorviTia.exe /S:AUTO /H:%HOST_NAME% /D:%DB_NAME% /MODE:VACCUM", strBat)
+        Assert.Contains("CALL %PATH_APP%\_batVACUUM_Start.bat", strBat)
+        Assert.Contains("SET PATH_APP=" & AppPath, strBat)
+
+        objForm.chkModeIndex.Checked = True
+        Pump()
+        Click(objForm.cmdAppBatINDEX)
+        strBat = ReadAppFile("_batReINDEX_CreateBatFile.bat")
+        Assert.Contains("CALL %PATH_APP%\lorviTia.exe /S:AUTO /H:%HOST_NAME% /D:%DB_NAME% /MODE:REINDEX", strBat)
+        Assert.Contains("CALL %PATH_APP%\_batReINDEX_Start.bat", strBat)
+    End Sub
+
+    <Fact>
+    Public Sub UnattendedRun_WritesTheBatchFileForASavedConnection()
+        Dim objForm = OpenTableView()
+        objForm.Close()
+        Pump()
+        RunProgram("/S:AUTO", "/H:" & Host, "/D:" & DbName, "/MODE:VACCUM")
+        Assert.Contains("-c ""VACUUM t_grow""", ReadAppFile("_batVACUUM_Start.bat"))
+
+        File.Delete(Path.Combine(AppPath, "_batVACUUM_Start.bat"))
+        RunProgram("/S:AUTO", "/H:unknown-host", "/D:" & DbName, "/MODE:VACCUM")
+        Assert.False(File.Exists(Path.Combine(AppPath, "_batVACUUM_Start.bat")))
+        Dim strLog = Directory.GetFiles(Path.Combine(AppPath, "log")).OrderBy(Function(f) f).Last()
+        Assert.Contains("パラメートは無効でした.", File.ReadAllText(strLog, ShiftJis))
+    End Sub
+
+    <Fact>
+    Public Sub Disconnect_ReopensTheConnectionPanelAndKeepsTheTaskLabels()
+        Dim objForm = OpenForm()
+        ConnectAndCreateObjects(objForm)
+        Click(objForm.cmd04)
+        Click(objForm.cmdDisConnect)
+        Assert.True(objForm.panPostgreSQL.Enabled)
+        Assert.False(objForm.panTableInfo.Enabled)
+        Assert.Equal("", objForm.txtCheckUserDB.Text)
+        Assert.Contains("LBL04:OK", File.ReadAllText(Path.Combine(AppPath, "Setting", "UserDbSetting_" & User & "-" & DbName & ".ini")))
+
+        Click(objForm.cmdPostgreSQLConnect)
+        Assert.Equal({"OK", "-"}, {objForm.lbl04.Text, objForm.lbl05.Text})
+    End Sub
+
+    <Fact>
+    Public Sub Close_WritesTheSettingsAndTheLog()
+        Dim objForm = OpenForm()
+        Connect(objForm, "")
+        Click(objForm.cmdClose)
+        Assert.True(objForm.IsDisposed)
+        For Each strName In {"lorviTia_frmMain_FormSetting.ini", "lorviTia_frmMain_Setting.ini", "lorviTia_frmMain_ControlSetting.ini"}
+            Assert.True(File.Exists(Path.Combine(AppPath, "Setting", strName)), strName)
+        Next
+        Assert.True(File.Exists(DbListFile))
+        Dim strLog = Directory.GetFiles(Path.Combine(AppPath, "log")).Single()
+        Assert.Contains("[ERROR] : Host Name.が未設定です.", File.ReadAllText(strLog, ShiftJis))
     End Sub
 
 End Class

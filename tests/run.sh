@@ -22,7 +22,7 @@ packages=$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: *//')
 export MONO_IOMAP=all PGPASSWORD=$LORVITIA_TEST_PASSWORD
 status=0
 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
-  tests/bin/Release/net48/lorviTia.Tests.dll -noshadow -xml "$work/results.xml" || status=$?
+  tests/bin/Release/net48/lorviTia.Tests.dll -noshadow -xml "$work/results.xml" "$@" || status=$?
 # The closing line in the plain form: N passed, N failed.
 if [ -f "$work/results.xml" ]; then
   line=$(grep -o '<assembly [^>]*>' "$work/results.xml" | head -n 1)

@@ -505,7 +505,7 @@ cmdPostgreSQLConnect_Click_exit:
             Exit Sub
         End If
         e.DrawBackground()
-        TextRenderer.DrawText(e.Graphics, lstLog.Items(e.Index).ToString, e.Font, e.Bounds, e.ForeColor, TextFormatFlags.Left)
+        TextRenderer.DrawText(e.Graphics, lstLog.Items(e.Index).ToString, e.Font, e.Bounds, e.ForeColor, TextFormatFlags.Left Or TextFormatFlags.SingleLine)
         e.DrawFocusRectangle()
     End Sub
 #End Region  'デバックボックスを閉じる 

@@ -1,4 +1,4 @@
-Imports System.IO
+﻿Imports System.IO
 
 ''' <summary>One test for each job of the program, through frmMain as the program makes it.</summary>
 Public Class JobTests
@@ -62,16 +62,22 @@ Public Class JobTests
         Assert.False(objForm.panTableInfo.Enabled)
         Assert.True(objForm.panPostgreSQL.Enabled)
 
-        ' lstLog is drawn by its owner: the entry's text must reach the screen.
+        ' lstLog is drawn by its owner: each entry's text must reach the screen on its own row,
+        ' and a dated entry's message too, right of the date and time.
+        Connect(objForm)
         Dim objList = objForm.lstLog
+        Dim intDated = LogLines(objForm).FindIndex(Function(s) s.EndsWith("PostgreSQL.に接続しました."))
+        Dim intDateWidth = TextRenderer.MeasureText(LogLines(objForm)(intDated).Substring(0, 22), objList.Font).Width
         Using objBitmap As New Bitmap(objList.Width, objList.Height)
             objList.DrawToBitmap(objBitmap, New Rectangle(Point.Empty, objList.Size))
-            Dim objRow = objList.GetItemRectangle(0)
-            Dim objColors As New HashSet(Of Integer)
-            For intX = objRow.Left + 2 To objRow.Right - 3
-                objColors.Add(objBitmap.GetPixel(intX, objRow.Top + objRow.Height \ 2).ToArgb())
+            For Each intRow In {0, intDated}
+                Dim objRow = objList.GetItemRectangle(intRow)
+                Dim objColors As New HashSet(Of Integer)
+                For intX = objRow.Left + If(intRow = 0, 2, intDateWidth) To objRow.Right - 3
+                    objColors.Add(objBitmap.GetPixel(intX, objRow.Top + objRow.Height \ 2).ToArgb())
+                Next
+                Assert.True(objColors.Count > 2, "the log entry " & intRow & " is not drawn")
             Next
-            Assert.True(objColors.Count > 2, "the log entry is not drawn")
         End Using
     End Sub
 

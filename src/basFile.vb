@@ -83,10 +83,10 @@ Module basFile
         Return If(bolSpace, strName.Replace(" "c, "_"c), strName)
     End Function
 
-    ''' <summary>Opens the folder or file in the desktop's file manager.</summary>
+    ''' <summary>Opens the folder or file in Windows Explorer (stubs/explorer.exe on Linux).</summary>
     Public Sub pOpenExplorer(ByVal strPath As String)
         Try
-            Process.Start(strPath)
+            Process.Start("explorer.exe", strPath)
         Catch ex As Exception
         End Try
     End Sub

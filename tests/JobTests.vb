@@ -312,4 +312,15 @@ Public Class JobTests
         Assert.Contains("[ERROR] : Host Name.が未設定です.", File.ReadAllText(strLog, ShiftJis))
     End Sub
 
+    <Fact>
+    Public Sub OpenFolder_HandsTheProgramsFolderToExplorer()
+        ' stubs/explorer.exe, on PATH in tests/run.sh, records each path it is given in EXPLORER_LOG.
+        Dim strRecord = Environment.GetEnvironmentVariable("EXPLORER_LOG")
+        File.Delete(strRecord)
+        Dim objForm = OpenForm()
+        Click(objForm.cmdOpenFolder)
+        Threading.SpinWait.SpinUntil(Function() File.Exists(strRecord) AndAlso File.ReadAllText(strRecord).EndsWith(vbLf), 10000)
+        Assert.Equal({AppPath}, File.ReadAllLines(strRecord))
+    End Sub
+
 End Class

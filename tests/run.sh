@@ -9,6 +9,8 @@ export LORVITIA_TEST_USER=lorvitia LORVITIA_TEST_PASSWORD=lorvitia-test
 work=$(mktemp -d)
 # The saved connections go to the user's application-data folder: keep the tests' own apart.
 export XDG_CONFIG_HOME=$work/config
+# stubs/explorer.exe stands in for Windows Explorer and records each path it is given.
+export PATH=$PWD/stubs:$PATH EXPLORER_LOG=$work/explorer.exe.log
 as_pg() { if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else "$@"; fi; }
 [ "$(id -u)" = 0 ] && chown postgres "$work"
 echo "$LORVITIA_TEST_PASSWORD" > "$work/pw"

@@ -1,4 +1,4 @@
-﻿Imports System.IO
+Imports System.IO
 
 ''' <summary>One test for each job of the program, through frmMain as the program makes it.</summary>
 Public Class JobTests

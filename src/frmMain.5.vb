@@ -120,8 +120,7 @@ Partial Public Class frmMain
                 .WriteLine("SET HOST_NAME=" & txtNpgSQLHostName.Text.Trim())
                 .WriteLine("SET USER_NAME=" & txtNpgSQLUserName.Text.Trim())
                 .WriteLine("SET DB_NAME=" & txtNpgSQLDbName.Text.Trim())
-                .WriteLine("SET PW=" & txtNpgSQLPassword.Text.Trim())
-                .WriteLine("SET PGPASSWORD=" & txtNpgSQLPassword.Text.Trim())
+                .WriteLine("SET PGPASSFILE=" & PutPassFile())
 
                 ' 空白行
                 .WriteLine("")
@@ -318,8 +317,7 @@ Partial Public Class frmMain
                 .WriteLine("SET HOST_NAME=" & txtNpgSQLHostName.Text.Trim())
                 .WriteLine("SET USER_NAME=" & txtNpgSQLUserName.Text.Trim())
                 .WriteLine("SET DB_NAME=" & txtNpgSQLDbName.Text.Trim())
-                .WriteLine("SET PW=" & txtNpgSQLPassword.Text.Trim())
-                .WriteLine("SET PGPASSWORD=" & txtNpgSQLPassword.Text.Trim())
+                .WriteLine("SET PGPASSFILE=" & PutPassFile())
 
                 ' 空白行
                 .WriteLine("")
@@ -367,6 +365,35 @@ Partial Public Class frmMain
         End Try
 
     End Sub
+
+    '========================================================================================
+    '機能      : psql のパスワードファイル（ユーザーの AppData\postgresql\pgpass.conf）に
+    '            接続先の行を書き、そのパスを返す。バッチファイルにはパスワードを書かず、
+    '            SET PGPASSFILE= でこのファイルを指す。
+    '========================================================================================
+    Private Function PutPassFile() As String
+        Dim strFolder As String = pAdd_PathFileNet(pGetPath2AppData(), "postgresql")
+        Dim strPathFile As String = pAdd_PathFileNet(strFolder, "pgpass.conf")
+        Dim strFields() As String = {txtNpgSQLHostName.Text, txtNpgSQLPort.Text, txtNpgSQLDbName.Text,
+                                     txtNpgSQLUserName.Text, txtNpgSQLPassword.Text}
+        Dim objLines As New List(Of String)
+
+        ' 行は host:port:database:username:password。項目の中の \ と : には \ を付ける。
+        For intNum As Integer = 0 To strFields.Length - 1
+            strFields(intNum) = strFields(intNum).Trim().Replace("\", "\\").Replace(":", "\:")
+        Next
+        Dim strKey As String = String.Join(":", strFields, 0, 4) & ":"
+
+        pCreateFolder(strFolder)
+        If System.IO.File.Exists(strPathFile) Then
+            objLines.AddRange(System.IO.File.ReadAllLines(strPathFile))
+        End If
+        ' psql は最初に合う行を使うので、同じ接続先の古い行を除いて先頭に書く。
+        objLines.RemoveAll(Function(s) s.StartsWith(strKey))
+        objLines.Insert(0, strKey & strFields(4))
+        System.IO.File.WriteAllLines(strPathFile, objLines)
+        Return strPathFile
+    End Function
 
     '========================================================================================
     '機能      : 履歴登録用のバッチファイル作成
@@ -461,8 +488,7 @@ Partial Public Class frmMain
                 strTask = strTask & vbNewLine & "SET HOST_NAME=" & txtNpgSQLHostName.Text.Trim()
                 strTask = strTask & vbNewLine & "SET USER_NAME=" & txtNpgSQLUserName.Text.Trim()
                 strTask = strTask & vbNewLine & "SET DB_NAME=" & txtNpgSQLDbName.Text.Trim()
-                strTask = strTask & vbNewLine & "SET PW=" & txtNpgSQLPassword.Text.Trim()
-                strTask = strTask & vbNewLine & "SET PGPASSWORD=" & txtNpgSQLPassword.Text.Trim()
+                strTask = strTask & vbNewLine & "SET PGPASSFILE=" & PutPassFile()
 
                 strTask &= vbNewLine
                 strTask &= vbNewLine & "MKDIR .\log"
@@ -515,8 +541,7 @@ Partial Public Class frmMain
                 strTask = strTask & vbNewLine & "SET HOST_NAME=" & txtNpgSQLHostName.Text.Trim()
                 strTask = strTask & vbNewLine & "SET USER_NAME=" & txtNpgSQLUserName.Text.Trim()
                 strTask = strTask & vbNewLine & "SET DB_NAME=" & txtNpgSQLDbName.Text.Trim()
-                strTask = strTask & vbNewLine & "SET PW=" & txtNpgSQLPassword.Text.Trim()
-                strTask = strTask & vbNewLine & "SET PGPASSWORD=" & txtNpgSQLPassword.Text.Trim()
+                strTask = strTask & vbNewLine & "SET PGPASSFILE=" & PutPassFile()
 
                 strTask &= vbNewLine
                 strTask &= vbNewLine & "MKDIR .\log"

@@ -154,8 +154,7 @@ Partial Public Class frmMain
       StreamWriter_clsOutput.WriteLine("SET HOST_NAME=" & txtNpgSQLHostName.Text.Trim())
       StreamWriter_clsOutput.WriteLine("SET USER_NAME=" & txtNpgSQLUserName.Text.Trim())
       StreamWriter_clsOutput.WriteLine("SET DB_NAME=" & txtNpgSQLDbName.Text.Trim())
-      StreamWriter_clsOutput.WriteLine("SET PW=" & txtNpgSQLPassword.Text.Trim())
-      StreamWriter_clsOutput.WriteLine("SET PGPASSWORD=" & txtNpgSQLPassword.Text.Trim())
+      StreamWriter_clsOutput.WriteLine("SET PGPASSFILE=" & PutPassFile())
 
       StreamWriter_clsOutput.WriteLine("")
       StreamWriter_clsOutput.WriteLine("REM ログファイル名")
@@ -405,8 +404,7 @@ Partial Public Class frmMain
       StreamWriter_clsOutput.WriteLine("SET HOST_NAME=" & txtNpgSQLHostName.Text.Trim())
       StreamWriter_clsOutput.WriteLine("SET USER_NAME=" & txtNpgSQLUserName.Text.Trim())
       StreamWriter_clsOutput.WriteLine("SET DB_NAME=" & txtNpgSQLDbName.Text.Trim())
-      StreamWriter_clsOutput.WriteLine("SET PW=" & txtNpgSQLPassword.Text.Trim())
-      StreamWriter_clsOutput.WriteLine("SET PGPASSWORD=" & txtNpgSQLPassword.Text.Trim())
+      StreamWriter_clsOutput.WriteLine("SET PGPASSFILE=" & PutPassFile())
       ''
       StreamWriter_clsOutput.WriteLine("")
       StreamWriter_clsOutput.WriteLine("")

@@ -213,6 +213,24 @@ Public MustInherit Class FormTestBase
         Return objForm.lstLog.Items.Cast(Of Object).Select(Function(o) o.ToString()).ToList()
     End Function
 
+    ''' <summary>
+    ''' Runs psql on the test database as the batch file runs it: with no password but the one in
+    ''' the password file that the batch file names in SET PGPASSFILE=. Gives psql's exit code.
+    ''' </summary>
+    Protected Function RunPsql(strBat As String, ParamArray strArgs() As String) As Integer
+        Dim strPassFile = RegularExpressions.Regex.Match(strBat, "SET PGPASSFILE=(.*)").Groups(1).Value.TrimEnd()
+        ' psql on Linux reads a password file only when its owner alone may read it.
+        Process.Start("chmod", "600 """ & strPassFile & """").WaitForExit()
+        Dim objStart As New ProcessStartInfo("psql", String.Join(" ", {"-q", "-w", "-h", Host, "-p", Port, "-U", User, "-d", DbName}.Concat(strArgs))) With {
+            .UseShellExecute = False}
+        objStart.EnvironmentVariables.Remove("PGPASSWORD")
+        objStart.EnvironmentVariables("PGPASSFILE") = strPassFile
+        Using objProcess = Process.Start(objStart)
+            objProcess.WaitForExit()
+            Return objProcess.ExitCode
+        End Using
+    End Function
+
     Protected Shared Function ReadAppFile(strName As String) As String
         Return File.ReadAllText(Path.Combine(AppPath, strName), ShiftJis)
     End Function

@@ -141,11 +141,9 @@ Public Class JobTests
         Assert.Contains("-f .\_SQLInSert_HIS_PG_STAT_ALL_TABLES.sql", ReadAppFile("_batTask_HisPGStat" & strSuffix & ".txt"))
 
         Sql("CREATE TABLE t_data (id int)")
-        Dim objStart As New ProcessStartInfo("psql", String.Join(" ", "-q", "-h", Host, "-p", Port, "-U", User, "-d", DbName,
-                                             "-f", Path.Combine(AppPath, "_SQLInSert_HIS_PG_STAT_ALL_TABLES.sql"))) With {
-            .UseShellExecute = False}
-        objStart.EnvironmentVariables("PGPASSWORD") = Password
-        Process.Start(objStart).WaitForExit()
+        Dim strBat = ReadAppFile("_batTask_HisPGStat" & strSuffix & ".txt")
+        Assert.DoesNotContain(Password, strBat)
+        Assert.Equal(0, RunPsql(strBat, "-f", Path.Combine(AppPath, "_SQLInSert_HIS_PG_STAT_ALL_TABLES.sql")))
         Assert.Equal(1L, Sql("SELECT count(*) FROM _his_pg_stat_all_tables WHERE his_ymd = current_date AND table_name = 't_data'"))
 
         ' A .bat of the same name is already there: the task file is not written again.
@@ -225,6 +223,7 @@ Public Class JobTests
         Assert.Contains("-c ""VACUUM t_small""", strBat)
         Assert.DoesNotContain(CurrentPartition & """", strBat)
         Assert.Contains("SET DB_NAME=" & DbName, strBat)
+        Assert.DoesNotContain(Password, strBat)
 
         objForm.chkPara.Checked = True
         objForm.chkAddDbName.Checked = True
@@ -248,6 +247,9 @@ Public Class JobTests
         Dim strBat = ReadAppFile("_batReINDEX_Start.bat")
         Assert.Contains("-c ""REINDEX INDEX t_idx_pkey""", strBat)
         Assert.DoesNotContain("gone_idx""", strBat)
+        ' The password stays out of the batch file; psql finds it in the file that it names.
+        Assert.DoesNotContain(Password, strBat)
+        Assert.Equal(0, RunPsql(strBat, "-c", """REINDEX INDEX t_idx_pkey"""))
     End Sub
 
     <Fact>

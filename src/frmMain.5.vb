@@ -330,7 +330,7 @@ Partial Public Class frmMain
                 .WriteLine("")
 
                 strKeyParam = "/S:AUTO /H:%HOST_NAME% /D:%DB_NAME% " & mKEY_PARA_MODE & mKEY_PARA_VACCUM
-                .WriteLine("CALL %PATH_APP%\" & pGetAppExeName & " " & strKeyParam)
+                .WriteLine("CALL ""%PATH_APP%\" & pGetAppExeName & """ " & strKeyParam)
 
                 ' 空白行
                 .WriteLine("")
@@ -340,7 +340,7 @@ Partial Public Class frmMain
                 ' 空白行
                 .WriteLine("")
                 .WriteLine("REM 作成された、VACUUMのバッチファイルを実行する.")
-                .WriteLine("CALL %PATH_APP%\" & strTask)
+                .WriteLine("CALL ""%PATH_APP%\" & strTask & """")
 
                 '---- End of Macro
                 .WriteLine("")

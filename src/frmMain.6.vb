@@ -416,14 +416,14 @@ Partial Public Class frmMain
 
       strCMD_Param = "/S:AUTO /H:%HOST_NAME% /D:%DB_NAME% " & mKEY_PARA_MODE & mKEY_PARA_REINDEX
 
-      StreamWriter_clsOutput.WriteLine("CALL %PATH_APP%\" & pGetAppExeName() & " " & strCMD_Param)
+      StreamWriter_clsOutput.WriteLine("CALL ""%PATH_APP%\" & pGetAppExeName() & """ " & strCMD_Param)
 
       StreamWriter_clsOutput.WriteLine("")
       StreamWriter_clsOutput.WriteLine("REM 30秒.休憩")
       StreamWriter_clsOutput.WriteLine("TIMEOUT 30")
       StreamWriter_clsOutput.WriteLine("")
       StreamWriter_clsOutput.WriteLine("REM 作成された、REINDEX のバッチファイルを実行する.")
-      StreamWriter_clsOutput.WriteLine("CALL %PATH_APP%\" & OutFileName_DATA_ReINDEX)
+      StreamWriter_clsOutput.WriteLine("CALL ""%PATH_APP%\" & OutFileName_DATA_ReINDEX & """")
       StreamWriter_clsOutput.WriteLine("")
       StreamWriter_clsOutput.WriteLine("REM End Of File")
 

@@ -258,16 +258,19 @@ Public Class JobTests
         ConnectAndCreateObjects(objForm)
         Click(objForm.cmdAppBatVACUUM)
         Dim strBat = ReadAppFile("_batVACUUM_CreateBatFile.bat")
-        Assert.Contains("CALL %PATH_APP%\lorviTia.exe /S:AUTO /H:%HOST_NAME% /D:%DB_NAME% /MODE:VACCUM", strBat)
-        Assert.Contains("CALL %PATH_APP%\_batVACUUM_Start.bat", strBat)
+        ' The paths are quoted, for a program folder with spaces in its name.
+        Assert.Contains("CALL ""%PATH_APP%\lorviTia.exe"" /S:AUTO /H:%HOST_NAME% /D:%DB_NAME% /MODE:VACCUM", strBat)
+        Assert.Contains("CALL ""%PATH_APP%\_batVACUUM_Start.bat""", strBat)
+        Assert.DoesNotContain(Password, strBat)
         Assert.Contains("SET PATH_APP=" & AppPath, strBat)
 
         objForm.chkModeIndex.Checked = True
         Pump()
         Click(objForm.cmdAppBatINDEX)
         strBat = ReadAppFile("_batReINDEX_CreateBatFile.bat")
-        Assert.Contains("CALL %PATH_APP%\lorviTia.exe /S:AUTO /H:%HOST_NAME% /D:%DB_NAME% /MODE:REINDEX", strBat)
-        Assert.Contains("CALL %PATH_APP%\_batReINDEX_Start.bat", strBat)
+        Assert.Contains("CALL ""%PATH_APP%\lorviTia.exe"" /S:AUTO /H:%HOST_NAME% /D:%DB_NAME% /MODE:REINDEX", strBat)
+        Assert.Contains("CALL ""%PATH_APP%\_batReINDEX_Start.bat""", strBat)
+        Assert.DoesNotContain(Password, strBat)
     End Sub
 
     <Fact>

@@ -559,7 +559,7 @@ Module basPostgreSQL
         Dim strMsg As String = ""
         ' The dot before the milliseconds becomes an underscore, because an unquoted dot in a
         ' table name is read as a schema separator.
-        Dim strAddNm As String = "_temp_" & Now.ToString("hhMMss.fff").Replace(".", "_")
+        Dim strAddNm As String = "_temp_" & Now.ToString("HHmmss.fff").Replace(".", "_")
         Dim strnewTableNm As String = ""
         Dim sFailed As Boolean = False
 
@@ -681,9 +681,9 @@ Module basPostgreSQL
                     If rfd.intCharacterLength = 0 And rfd.intNumericPrecision = 0 Then
                     Else
                         Select Case rfd.strTypeNm.ToLower
-                            ' bigint is written without a size, although information_schema
-                            ' reports a numeric precision for it.
-                            Case "bigint"
+                            ' The integer and floating-point types are written without a size,
+                            ' although information_schema reports a numeric precision for them.
+                            Case "bigint", "integer", "smallint", "real", "double precision"
                             Case Else
                                 If rfd.intCharacterLength > 0 Then
                                     strSQL &= "(" & rfd.intCharacterLength.ToString & ") "
@@ -1273,6 +1273,9 @@ Module basPostgreSQL
             rMsg = "pNPGViewTableOne.でエラーがありました."
             rMsg &= vbCrLf & " " & ex.Message
         Finally
+            If reader IsNot Nothing Then
+                reader.Close()
+            End If
             objNpgCmd.Dispose()
         End Try
     End Function

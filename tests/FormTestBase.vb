@@ -57,12 +57,18 @@ Public MustInherit Class FormTestBase
         End Get
     End Property
 
-    ''' <summary>Runs one statement on the database and gives the first value it returns.</summary>
-    Protected Shared Function Sql(strDb As String, strSql As String, ParamArray objValues() As Object) As Object
+    ''' <summary>An open connection to the database.</summary>
+    Protected Shared Function OpenConnection(strDb As String) As NpgsqlConnection
         Dim objBuilder As New NpgsqlConnectionStringBuilder With {
             .Host = Host, .Port = CInt(Port), .Username = User, .Password = Password, .Database = strDb, .Pooling = False}
-        Using objConn As New NpgsqlConnection(objBuilder.ConnectionString)
-            objConn.Open()
+        Dim objConn As New NpgsqlConnection(objBuilder.ConnectionString)
+        objConn.Open()
+        Return objConn
+    End Function
+
+    ''' <summary>Runs one statement on the database and gives the first value it returns.</summary>
+    Protected Shared Function Sql(strDb As String, strSql As String, ParamArray objValues() As Object) As Object
+        Using objConn = OpenConnection(strDb)
             Using objCmd As New NpgsqlCommand(strSql, objConn)
                 For intNum = 0 To objValues.Length - 1
                     objCmd.Parameters.AddWithValue("p" & intNum, objValues(intNum))

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports Npgsql
 
 ''' <summary>The rules and error paths that the jobs rest on, related cases grouped.</summary>
 Public Class RuleTests
@@ -47,6 +48,21 @@ Public Class RuleTests
         File.WriteAllLines(strFile, {"VACUUM_NUM:12000", "INDEX_NUM:12000"})
         objForm = OpenForm()
         Assert.Equal({"9999", "9999"}, {objForm.txtVACUUM_Num.Text, objForm.txtINDEX_Num.Text})
+    End Sub
+
+    <Fact>
+    Public Sub TemporaryTableCopy_TakesTheColumnsWithTheirTypes()
+        Sql("CREATE TABLE t_types (id integer NOT NULL, s smallint, r real, d double precision, b bigint, n numeric(11,2), v varchar(10))")
+        Using objConn = OpenConnection(DbName)
+            Dim strAddNm As String = ""
+            Dim objLogs As New List(Of String)
+            Assert.Equal(basComm.eRetCode.ok, basPostgreSQL.pNPG_TEMPORARYTableCreate(objConn, "public", "t_types", "id", strAddNm, objLogs))
+            Using objCmd As New NpgsqlCommand("SELECT string_agg(format_type(atttypid, atttypmod), ',' ORDER BY attnum) FROM pg_attribute" &
+                                              " WHERE attrelid = @p0::regclass AND attnum > 0", objConn)
+                objCmd.Parameters.AddWithValue("p0", "temp_t_types" & strAddNm)
+                Assert.Equal("integer,smallint,real,double precision,bigint,numeric(11,2),character varying(10)", objCmd.ExecuteScalar())
+            End Using
+        End Using
     End Sub
 
     <Fact>

@@ -112,6 +112,7 @@ Partial Public Class frmMain
             '環境他整った..処理を実行するかな...
             Call AutoRunApp(strMode)
         Catch ex As Exception
+            Call AddLog("frmMain_Shown.でエラーがありました. " & ex.Message, True, True)
         End Try
 
 frmMain_Shown_exit:
@@ -119,7 +120,7 @@ frmMain_Shown_exit:
         Call pShowMessageLabel(Me, lblMessage, False, "接続中です...", 3)
         objGrid.Cursor = Me.Cursor
 
-        ' In auto-run mode the form closes after one pass. This also happens after a swallowed
+        ' In auto-run mode the form closes after one pass. This also happens after a logged
         ' exception.
         If mbolAutoRun Then
             Me.Close()
@@ -252,7 +253,7 @@ cmdPostgreSQLConnect_Click_exit:
             Exit Sub
         End If
 
-        mbolEvents = False
+        mbolEvents = True
 
         Call pEnabledCommandBoutton(Me, False, False, True)
         Call pShowMessageLabel(Me, lblMessage, True, "データ取得中です...", 3)
@@ -675,7 +676,8 @@ cmdPostgreSQLConnect_Click_exit:
         Else
             If strMode.ToUpper.IndexOf(mKEY_PARA_VACCUM) > -1 Then
                 bolVaccum = True
-            ElseIf strMode.ToUpper.IndexOf(mKEY_PARA_REINDEX) > -1 Then
+            End If
+            If strMode.ToUpper.IndexOf(mKEY_PARA_REINDEX) > -1 Then
                 bolIndex = True
             End If
         End If
@@ -852,8 +854,9 @@ cmdPostgreSQLConnect_Click_exit:
                             txtNpgSQLDbName.Text = strVal
                     End Select
                 Loop Until strBuf Is Nothing
-                objFile.Close()
             Catch ex As Exception
+            Finally
+                objFile.Close()
             End Try
         Else
             If System.IO.File.Exists(strPathFile) Then

@@ -345,6 +345,7 @@ Partial Public Class frmMain
         ' The flag stays True for the whole rebuild; a call made while it is set returns without
         ' touching the grid.
         If mbolGridEventsIni = True Then
+            objGr.Dispose()
             Exit Sub
         End If
         mbolGridEventsIni = True
@@ -477,6 +478,7 @@ Partial Public Class frmMain
         ' rebuild still see it set.
         Call pDoevents()
         mbolGridEventsIni = False
+        objGr.Dispose()
     End Sub
 #End Region
 
@@ -510,7 +512,7 @@ Partial Public Class frmMain
                 strMsg = "Host Name.が未設定です."
                 txtNpgSQLHostName.Focus()
                 '-----Port
-            ElseIf CDbl(strPort) > 99999 And txtNpgSQLPort.Text.Trim.Length > 0 Then
+            ElseIf CDbl(strPort) > 65535 And txtNpgSQLPort.Text.Trim.Length > 0 Then
                 strMsg = "Port.が正しくありません."
                 txtNpgSQLPort.Focus()
             ElseIf CDbl(strPort) < 0 And txtNpgSQLPort.Text.Trim.Length > 0 Then
@@ -572,6 +574,10 @@ Partial Public Class frmMain
         ' The return value of the connect call becomes this function's result, and the callers
         ' stop on failed.
         NPGConnection = pNPGDbConnection(pinfDbSetting, mNpgConn, objList, True, strTableList)
+        If NPGConnection = eRetCode.failed Then
+            AddLog(objList(0), True, True)
+            Exit Function
+        End If
 
         pAddListBoxItem(strTableList, lstDbList, True, False, True, False, False, False, True)
 
@@ -588,7 +594,8 @@ Partial Public Class frmMain
         NPGChkObject = eRetCode.failed
         Dim objListNPGFields As New List(Of pinfNPGFields)
         Dim strMsg As String
-        ' lngNgCnt starts at 0, so the result is ok only when all three objects are found.
+        ' lngNgCnt starts at 0, so the result is ok only when all three objects are found and no
+        ' check threw.
         Dim lngNgCnt As Integer
 
         strMsg = ""
@@ -647,6 +654,7 @@ Partial Public Class frmMain
             strMsg = "NPGChkObject.でエラーがありました."
             strMsg = strMsg & vbCrLf & " " & ex.Message
             MessageBox.Show(Me, strMsg, "確認", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            lngNgCnt = lngNgCnt + 1
         Finally
             ' The connection is closed in every case, so each check or create call opens a new one
             ' through NPGConnection.
@@ -817,6 +825,11 @@ Partial Public Class frmMain
                 MessageBox.Show(Me, strMsg, "Confirm", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
 
+        Finally
+            ' NPGChkObject と同じく、コマンドとコネクションを閉じる.
+            objNpgCmd.Dispose()
+            mNpgConn.Close()
+            mNpgConn.Dispose()
         End Try
 
         ' The label reflects the result of this create attempt, not a fresh existence check.

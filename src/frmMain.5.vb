@@ -37,6 +37,7 @@ Partial Public Class frmMain
         Dim intRow As Integer = 0
         Dim intCrCounter As Integer = 0
         Dim bolErr As Boolean = False
+        Dim bolFile_Err As Boolean = False
 
         ' VACUUM.のアプリケーション/バッチファイル名
         strFILENAME = GetBatVACUUMname()
@@ -162,7 +163,7 @@ Partial Public Class frmMain
 
                         .WriteLine("psql -h %HOST_NAME% -U %USER_NAME% -d %DB_NAME% -c """ & strNowTask & """  2>> %LOG_FILE%")
                         .WriteLine("ECHO.")
-                        .WriteLine("ECHO --> " & strTableName & " : %DATE% %TIME% >> %LOG_FILE% ")
+                        .WriteLine("ECHO --^> " & strTableName & " : %DATE% %TIME% >> %LOG_FILE% ")
 
                         .WriteLine("ECHO. >> %LOG_FILE% ")
                         .WriteLine("ECHO. >> %LOG_FILE% ")
@@ -215,13 +216,16 @@ Partial Public Class frmMain
             End If
             AddLog(strMassage.Replace(vbNewLine, ""), True, True)
             bolErr = True
+            bolFile_Err = True
         Finally
             If bolFile_Open = True Then
                 objFile.Close()
             End If
 
-            ' バッチファイルを作成したら、コピー先にコピーする。
-            pFileMove(strFILENAME_BAT, strFILENAME_BAT_NowMove)
+            ' バッチファイルを作成したら、コピー先にコピーする。書込み中のエラーでは、途中までのファイルは移さない。
+            If bolFile_Err = False Then
+                pFileMove(strFILENAME_BAT, strFILENAME_BAT_NowMove)
+            End If
         End Try
 
     End Sub
@@ -360,8 +364,10 @@ Partial Public Class frmMain
                 objFile.Close()
             End If
 
-            ' バッチファイルを作成したら、コピー先にコピーする。
-            pFileMove(strFILENAME_BAT, strFILENAME_BAT_NowMove)
+            ' バッチファイルを作成したら、コピー先にコピーする。書込み中のエラーでは、途中までのファイルは移さない。
+            If bolErr = False Then
+                pFileMove(strFILENAME_BAT, strFILENAME_BAT_NowMove)
+            End If
         End Try
 
     End Sub

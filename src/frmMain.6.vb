@@ -64,6 +64,7 @@ Partial Public Class frmMain
     Dim strChk As String = ""
 
     Dim blnMSG As Boolean = False
+    Dim blnMSG_Error As Boolean = False
 
     '' パス取得
     strTemp_Path = pGetPath2Temp()
@@ -203,7 +204,7 @@ Partial Public Class frmMain
         StreamWriter_clsOutput.WriteLine("psql -h %HOST_NAME% -U %USER_NAME% -d %DB_NAME% -c """ & strChk & """  2>> %LOG_FILE%")
 
         StreamWriter_clsOutput.WriteLine("ECHO.")
-        StreamWriter_clsOutput.WriteLine("ECHO --> " & strPrePostType & " : %DATE% %TIME% >> %LOG_FILE% ")
+        StreamWriter_clsOutput.WriteLine("ECHO --^> " & strPrePostType & " : %DATE% %TIME% >> %LOG_FILE% ")
         StreamWriter_clsOutput.WriteLine("ECHO. >> %LOG_FILE% ")
         StreamWriter_clsOutput.WriteLine("ECHO. >> %LOG_FILE% ")
 
@@ -267,6 +268,7 @@ Partial Public Class frmMain
       Call AddLog(strMSG.Replace(vbCrLf, ""), True, True)
 
       blnMSG = True   ''エラー
+      blnMSG_Error = True
     Finally
 
       If blnStreamWriterOPEN_clsOutput = False Then
@@ -274,8 +276,10 @@ Partial Public Class frmMain
         StreamWriter_clsOutput.Close()
       End If
 
-      '' 一時フォルダーから実行フォルダ－へファイルを移動する関数
-      Call pFileMove(OutPathFileName_Temp, OutPathFileName_App)
+      '' 一時フォルダーから実行フォルダ－へファイルを移動する関数. 書込み中のエラーでは、途中までのファイルは移さない.
+      If blnMSG_Error = False Then
+        Call pFileMove(OutPathFileName_Temp, OutPathFileName_App)
+      End If
 
     End Try
 
@@ -430,10 +434,13 @@ Partial Public Class frmMain
     Catch ex As Exception
       strMSG = "putbatfile_ReINDEXApp.でエラーがありました."
       strMSG = strMSG & vbCrLf & " " & ex.Message
-      MessageBox.Show(Me, strMSG,
-                      "確認",
-                      MessageBoxButtons.OK,
-                      MessageBoxIcon.Exclamation)
+      If mbolAutoRun = True Then
+      Else
+        MessageBox.Show(Me, strMSG,
+                        "確認",
+                        MessageBoxButtons.OK,
+                        MessageBoxIcon.Exclamation)
+      End If
 
       Call AddLog(strMSG.Replace(vbCrLf, ""), True, True)
 
@@ -444,8 +451,10 @@ Partial Public Class frmMain
         StreamWriter_clsOutput.Close()
       End If
 
-      '' 一時フォルダーから実行フォルダ－へファイルを移動する関数
-      Call pFileMove(OutPathFileName_Temp, OutPathFileName_App)
+      '' 一時フォルダーから実行フォルダ－へファイルを移動する関数. 書込み中のエラーでは、途中までのファイルは移さない.
+      If blnMSG_Error = False Then
+        Call pFileMove(OutPathFileName_Temp, OutPathFileName_App)
+      End If
 
     End Try
 

@@ -572,21 +572,21 @@ cmdPostgreSQLConnect_Click_exit:
         Try
             Dim intColumn As Integer = objGrid.CurrentCell.ColumnIndex
             Dim intRow As Integer = objGrid.CurrentCell.RowIndex
-            Dim strChk As String = pIn2String(objGrid(0, intRow).Value, False, "", False)
+            Dim strChk As String = pIn2String(objGrid(COL_CHECK, intRow).Value, False, "", False)
             Dim intChk As Integer = CInt(pIn2Number(txtCheckNum.Text))
 
             Select Case intColumn
-                Case 0  'VACUUMフラグ
+                Case COL_CHECK  'VACUUMフラグ
                     ' Rows marked "-" cannot be toggled. An empty cell becomes checked and any
                     ' other value becomes off, and the counter in txtCheckNum moves by one either
                     ' way.
                     If strChk = "-" Then
                     ElseIf strChk.Length = 0 Then
                         intChk = intChk + 1
-                        objGrid(0, intRow).Value = pMSG_MARK_CHECK
+                        objGrid(COL_CHECK, intRow).Value = pMSG_MARK_CHECK
                     Else
                         intChk = intChk - 1
-                        objGrid(0, intRow).Value = pMSG_MARK_OFF
+                        objGrid(COL_CHECK, intRow).Value = pMSG_MARK_OFF
                     End If
                     txtCheckNum.Text = intChk.ToString & " "
             End Select
@@ -630,19 +630,19 @@ cmdPostgreSQLConnect_Click_exit:
         End If
 
         For i = 0 To objGrid.Rows.Count - 1
-            strCHK = pIn2String(objGrid.Item(0, i).Value, False, "", False)
+            strCHK = pIn2String(objGrid.Item(COL_CHECK, i).Value, False, "", False)
             If strCHK = "-" Then
                 Continue For
             End If
             ' Column 5 holds the table size and column 7 the day count. Tables of size zero are
             ' never checked.
-            dblテーブルの容量 = pIn2Number(objGrid.Item(5, i).Value)
+            dblテーブルの容量 = pIn2Number(objGrid.Item(COL_TOTAL_SIZE, i).Value)
             If bolAll = True Then
                 ' 10000 is above the largest clamped threshold (9999), so with bolAll every row
                 ' not marked "-" and not of zero size is checked.
                 dbl実行日数 = 10000
             Else
-                dbl実行日数 = pIn2Number(objGrid.Item(7, i).Value)
+                dbl実行日数 = pIn2Number(objGrid.Item(COL_DIFF_SIZE, i).Value)
             End If
 
             If dblテーブルの容量 = 0 Then
@@ -657,7 +657,7 @@ cmdPostgreSQLConnect_Click_exit:
                     intVACCUM = intVACCUM + 1
                 End If
             End If
-            objGrid.Item(0, i).Value = strVACCUM
+            objGrid.Item(COL_CHECK, i).Value = strVACCUM
         Next
         ' The count is rebuilt from scratch on every pass and shown with thousands separators,
         ' e.g. "1,234 ".

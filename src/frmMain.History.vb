@@ -248,14 +248,14 @@ Partial Public Class frmMain
                         ' intRowCount is the index of the row just added, taken as the last row of
                         ' the grid.
                         intRowCount = objGrid.RowCount - 1
-                        objGrid(0, intRowCount).Value = ""
+                        objGrid(COL_CHECK, intRowCount).Value = ""
 
                         'データ出力
-                        objGrid(1, intRowCount).Value = basComm.pIn2String(pNpgRds.Item("his_ymd"), False, "yyyy/MM/dd", False)
+                        objGrid(COL_DATE, intRowCount).Value = basComm.pIn2String(pNpgRds.Item("his_ymd"), False, "yyyy/MM/dd", False)
 
                         'テーブル名からその年を取得。
                         strTableValue_ = basComm.pIn2String(pNpgRds.Item("table_name"), False, "", False)
-                        objGrid(2, intRowCount).Value = strTableValue_
+                        objGrid(COL_TABLE_NAME, intRowCount).Value = strTableValue_
                         '上記のテーブルは日付部分で分割されているため、テーブル名からその年月を取得する。
                         strTableNameTarget = strTableValue_.ToLower()
 
@@ -286,15 +286,15 @@ Partial Public Class frmMain
                             If strTableNameTarget = strTableValue_ Then
                                 '何もしない
                             Else
-                                objGrid(4, intRowCount).Value = strTableNameTarget.Replace("_", "")
+                                objGrid(COL_TABLE_PARTITION, intRowCount).Value = strTableNameTarget.Replace("_", "")
 
                                 If chkMatchMonth.Checked = True Then
                                     '何もしない
                                 Else
                                     '削除対象..
-                                    If strBaseMonth <= objGrid(4, intRowCount).Value Then
+                                    If strBaseMonth <= objGrid(COL_TABLE_PARTITION, intRowCount).Value Then
                                         '当月以降
-                                        objGrid(0, intRowCount).Value = "-"
+                                        objGrid(COL_CHECK, intRowCount).Value = "-"
                                         objGrid.Rows(intRowCount).DefaultCellStyle.BackColor = Color.LightGray
 
                                         bolOFF = True
@@ -304,15 +304,15 @@ Partial Public Class frmMain
                         End If
 
                         'チェック
-                        objGrid(8, intRowCount).Value = basComm.pIn2Number(pNpgRds.Item("n_live_tup"))
-                        objGrid(9, intRowCount).Value = basComm.pIn2String(pNpgRds.Item("last_vacuum"), False, "yyyy/MM/dd HH:mm:ss", False)
+                        objGrid(COL_N_LIVE_TUP, intRowCount).Value = basComm.pIn2Number(pNpgRds.Item("n_live_tup"))
+                        objGrid(COL_LAST_VACUUM, intRowCount).Value = basComm.pIn2String(pNpgRds.Item("last_vacuum"), False, "yyyy/MM/dd HH:mm:ss", False)
                         'byteをメガバイトへ
                         dblOneSize0 = CType(basComm.pIn2Number(pNpgRds.Item("total_size")) / 1048576, Double)
                         dblOneSize = CType(basComm.pIn2Number(pNpgRds.Item("ptotal_size")) / 1048576, Double)
                         dblSizeDiff = CType(basComm.pIn2Number(pNpgRds.Item("DIFF")) / 1048576, Double)
-                        objGrid(5, intRowCount).Value = dblOneSize0
-                        objGrid(6, intRowCount).Value = dblOneSize
-                        objGrid(7, intRowCount).Value = dblSizeDiff
+                        objGrid(COL_TOTAL_SIZE, intRowCount).Value = dblOneSize0
+                        objGrid(COL_TOTAL_SIZE_PREV, intRowCount).Value = dblOneSize
+                        objGrid(COL_DIFF_SIZE, intRowCount).Value = dblSizeDiff
 
                         If bolOFF = True Then
                             '何もしない
@@ -321,25 +321,25 @@ Partial Public Class frmMain
                             ' RELID. The snapshot row refers to a table that no longer exists.
                             If basComm.pIn2Number(pNpgRds.Item("oid")) = 0 Then
                                 '実態がないテーブルのため色を変更。
-                                objGrid(0, intRowCount).Value = "-"
+                                objGrid(COL_CHECK, intRowCount).Value = "-"
                                 objGrid.Rows(intRowCount).DefaultCellStyle.BackColor = Color.LightGray
                             Else
                                 ' Growth at or above the threshold is pink. From 500 MB to 650 MB
                                 ' the diff is 150, which is at least the minimum threshold of 100.
                                 If dblSizeDiff >= intVACUUM_Num Then
-                                    objGrid(7, intRowCount).Style.BackColor = Color.LightPink
+                                    objGrid(COL_DIFF_SIZE, intRowCount).Style.BackColor = Color.LightPink
                                 ElseIf dblOneSize0 = dblOneSize And dblOneSize0 = 0 Then
-                                    objGrid(5, intRowCount).Style.BackColor = Color.LightGray
-                                    objGrid(6, intRowCount).Style.BackColor = Color.LightGray
-                                    objGrid(7, intRowCount).Style.BackColor = Color.LightGray
+                                    objGrid(COL_TOTAL_SIZE, intRowCount).Style.BackColor = Color.LightGray
+                                    objGrid(COL_TOTAL_SIZE_PREV, intRowCount).Style.BackColor = Color.LightGray
+                                    objGrid(COL_DIFF_SIZE, intRowCount).Style.BackColor = Color.LightGray
                                 Else
                                     ' Shrinking is shown in red text. Any other growth below the
                                     ' threshold, including no change on a non-empty object, is
                                     ' light blue.
                                     If dblSizeDiff < 0 Then
-                                        objGrid(7, intRowCount).Style.ForeColor = Color.Red
+                                        objGrid(COL_DIFF_SIZE, intRowCount).Style.ForeColor = Color.Red
                                     Else
-                                        objGrid(7, intRowCount).Style.BackColor = Color.LightBlue
+                                        objGrid(COL_DIFF_SIZE, intRowCount).Style.BackColor = Color.LightBlue
                                     End If
                                 End If
                             End If
@@ -578,15 +578,15 @@ Partial Public Class frmMain
 
                         objGrid.Rows.Add("ROW_" & Format(intRowCount, mFORMAT_NUM5))
                         intRowCount = objGrid.RowCount - 1
-                        objGrid(0, intRowCount).Value = ""
+                        objGrid(COL_CHECK, intRowCount).Value = ""
 
                         'データ出力
-                        objGrid(1, intRowCount).Value = basComm.pIn2String(pNpgRds.Item("his_ymd"), False, "yyyy/MM/dd", False)
+                        objGrid(COL_DATE, intRowCount).Value = basComm.pIn2String(pNpgRds.Item("his_ymd"), False, "yyyy/MM/dd", False)
 
                         'テーブル名からその年を取得。
                         strTableValue_ = basComm.pIn2String(pNpgRds.Item("table_name"), False, "", False)
-                        objGrid(2, intRowCount).Value = strTableValue_
-                        objGrid(3, intRowCount).Value = basComm.pIn2String(pNpgRds.Item("index_name"), False, "", False)
+                        objGrid(COL_TABLE_NAME, intRowCount).Value = strTableValue_
+                        objGrid(COL_INDEX_NAME, intRowCount).Value = basComm.pIn2String(pNpgRds.Item("index_name"), False, "", False)
 
                         '上記のテーブルは日付部分で分割されているため、テーブル名からその年月を取得する。
                         strTableNameTarget = strTableValue_.ToLower()
@@ -611,15 +611,15 @@ Partial Public Class frmMain
                             If strTableNameTarget = strTableValue_ Then
                                 '何もしない
                             Else
-                                objGrid(4, intRowCount).Value = strTableNameTarget.Replace("_", "")
+                                objGrid(COL_TABLE_PARTITION, intRowCount).Value = strTableNameTarget.Replace("_", "")
 
                                 If chkMatchMonth.Checked = True Then
                                     '何もしない
                                 Else
                                     '削除対象..
-                                    If strBaseMonth = objGrid(4, intRowCount).Value Then
+                                    If strBaseMonth = objGrid(COL_TABLE_PARTITION, intRowCount).Value Then
                                         '当月
-                                        objGrid(0, intRowCount).Value = "-"
+                                        objGrid(COL_CHECK, intRowCount).Value = "-"
                                         objGrid.Rows(intRowCount).DefaultCellStyle.BackColor = Color.LightGray
 
                                         bolOFF = True
@@ -632,9 +632,9 @@ Partial Public Class frmMain
                         dblOneSize0 = CType(basComm.pIn2Number(pNpgRds.Item("SIZE_BYTES")) / 1048576, Double)
                         dblOneSize = CType(basComm.pIn2Number(pNpgRds.Item("pSIZE_BYTES")) / 1048576, Double)
                         dblSizeDiff = CType(basComm.pIn2Number(pNpgRds.Item("DIFF")) / 1048576, Double)
-                        objGrid(5, intRowCount).Value = dblOneSize0
-                        objGrid(6, intRowCount).Value = dblOneSize
-                        objGrid(7, intRowCount).Value = dblSizeDiff
+                        objGrid(COL_TOTAL_SIZE, intRowCount).Value = dblOneSize0
+                        objGrid(COL_TOTAL_SIZE_PREV, intRowCount).Value = dblOneSize
+                        objGrid(COL_DIFF_SIZE, intRowCount).Value = dblSizeDiff
 
                         '表示しない判定を入れる。
                         If bolOFF = True Then
@@ -644,20 +644,20 @@ Partial Public Class frmMain
                             ' pg_stat_user_indexes for the public schema.
                             If basComm.pIn2String(pNpgRds.Item("cINDEX_NAME"), False, "", False).Length = 0 Then
                                 '実態がないインデックスのため色を変更。
-                                objGrid(0, intRowCount).Value = "-"
+                                objGrid(COL_CHECK, intRowCount).Value = "-"
                                 objGrid.Rows(intRowCount).DefaultCellStyle.BackColor = Color.LightGray
                             Else
                                 If dblSizeDiff >= intINDEX_Num Then
-                                    objGrid(7, intRowCount).Style.BackColor = Color.LightPink
+                                    objGrid(COL_DIFF_SIZE, intRowCount).Style.BackColor = Color.LightPink
                                 ElseIf dblOneSize0 = dblOneSize And dblOneSize0 = 0 Then
-                                    objGrid(5, intRowCount).Style.BackColor = Color.LightGray
-                                    objGrid(6, intRowCount).Style.BackColor = Color.LightGray
-                                    objGrid(7, intRowCount).Style.BackColor = Color.LightGray
+                                    objGrid(COL_TOTAL_SIZE, intRowCount).Style.BackColor = Color.LightGray
+                                    objGrid(COL_TOTAL_SIZE_PREV, intRowCount).Style.BackColor = Color.LightGray
+                                    objGrid(COL_DIFF_SIZE, intRowCount).Style.BackColor = Color.LightGray
                                 Else
                                     If dblSizeDiff < 0 Then
-                                        objGrid(7, intRowCount).Style.ForeColor = Color.Red
+                                        objGrid(COL_DIFF_SIZE, intRowCount).Style.ForeColor = Color.Red
                                     Else
-                                        objGrid(7, intRowCount).Style.BackColor = Color.LightBlue
+                                        objGrid(COL_DIFF_SIZE, intRowCount).Style.BackColor = Color.LightBlue
                                     End If
                                 End If
                             End If

@@ -178,7 +178,7 @@ Partial Public Class frmMain
 
       For intRow = 0 To objGrid.Rows.Count - 1
 
-        strChk = pIn2String(objGrid.Item(0, intRow).Value, False, "", False)
+        strChk = pIn2String(objGrid.Item(COL_CHECK, intRow).Value, False, "", False)
 
         If strChk <> pMSG_MARK_CHECK Then
           Continue For
@@ -186,11 +186,11 @@ Partial Public Class frmMain
 
         intREINDEX_Count = intREINDEX_Count + 1
 
-        strPrePostType = pIn2String(objGrid.Item(2, intRow).Value, False, "", False)
-        strSQL = pIn2String(objGrid.Item(3, intRow).Value, False, "", False)
-        dblRelPages = pIn2Number(objGrid.Item(5, intRow).Value)
-        dblRelTuples = pIn2Number(objGrid.Item(6, intRow).Value)
-        dblDeadTup = pIn2Number(objGrid.Item(7, intRow).Value)
+        strPrePostType = pIn2String(objGrid.Item(COL_TABLE_NAME, intRow).Value, False, "", False)
+        strSQL = pIn2String(objGrid.Item(COL_INDEX_NAME, intRow).Value, False, "", False)
+        dblRelPages = pIn2Number(objGrid.Item(COL_TOTAL_SIZE, intRow).Value)
+        dblRelTuples = pIn2Number(objGrid.Item(COL_TOTAL_SIZE_PREV, intRow).Value)
+        dblDeadTup = pIn2Number(objGrid.Item(COL_DIFF_SIZE, intRow).Value)
 
         strChk = strPrePostType & " : " & pAddLeftSpace(dblRelPages.ToString("#,0"), 10) & " : " & pAddLeftSpace(dblRelTuples.ToString("#,0"), 10) & " : " & pAddLeftSpace(dblDeadTup.ToString("#,0"), 10)
 

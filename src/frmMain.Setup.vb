@@ -386,17 +386,17 @@ Partial Public Class frmMain
 
         ' Columns are named COL_0..COL_9. The Select Case below and the Frozen index rely on these
         ' positions, so inserting a column shifts every index after it.
-        objGrid.Columns.Add("COL_" & 0.ToString, "Check")
+        objGrid.Columns.Add("COL_" & COL_CHECK.ToString, "Check")
 
-        objGrid.Columns.Add("COL_" & 1.ToString, "DATE")
-        objGrid.Columns.Add("COL_" & 2.ToString, "TABLE_NAME")
-        objGrid.Columns.Add("COL_" & 3.ToString, "INDEX_NAME")
-        objGrid.Columns.Add("COL_" & 4.ToString, "PARTITION" & vbCrLf & " yyymmdd ")
-        objGrid.Columns.Add("COL_" & 5.ToString, "Newest" & vbCrLf & "Size(MB)")
-        objGrid.Columns.Add("COL_" & 6.ToString, "Previous" & vbCrLf & "Size(MB)")
-        objGrid.Columns.Add("COL_" & 7.ToString, "Diff" & vbCrLf & "Size(MB)")
-        objGrid.Columns.Add("COL_" & 8.ToString, "N_LIVE_TUP")
-        objGrid.Columns.Add("COL_" & 9.ToString, "LAST" & vbCrLf & "VACUUM")
+        objGrid.Columns.Add("COL_" & COL_DATE.ToString, "DATE")
+        objGrid.Columns.Add("COL_" & COL_TABLE_NAME.ToString, "TABLE_NAME")
+        objGrid.Columns.Add("COL_" & COL_INDEX_NAME.ToString, "INDEX_NAME")
+        objGrid.Columns.Add("COL_" & COL_TABLE_PARTITION.ToString, "PARTITION" & vbCrLf & " yyymmdd ")
+        objGrid.Columns.Add("COL_" & COL_TOTAL_SIZE.ToString, "Newest" & vbCrLf & "Size(MB)")
+        objGrid.Columns.Add("COL_" & COL_TOTAL_SIZE_PREV.ToString, "Previous" & vbCrLf & "Size(MB)")
+        objGrid.Columns.Add("COL_" & COL_DIFF_SIZE.ToString, "Diff" & vbCrLf & "Size(MB)")
+        objGrid.Columns.Add("COL_" & COL_N_LIVE_TUP.ToString, "N_LIVE_TUP")
+        objGrid.Columns.Add("COL_" & COL_LAST_VACUUM.ToString, "LAST" & vbCrLf & "VACUUM")
 
         Dim objCol As DataGridViewColumn
 
@@ -410,23 +410,23 @@ Partial Public Class frmMain
 
             Select Case objCol.Index
                 'チェックボックス--------------------------
-                Case 0
+                Case COL_CHECK
                     ' Widths are multiples of the measured width of "A" in the form font. If "A"
                     ' measures 8 px, this column is 40 px and the name columns are 120 px.
                     objCol.Width = objGr.MeasureString(strWk, Font).Width * 5
                     objGrid.Columns(objCol.Index).CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
                     objCol.SortMode = DataGridViewColumnSortMode.Automatic
 
-                Case 1
+                Case COL_DATE
                     objCol.Width = objGr.MeasureString(strWk, Font).Width * 7
                     objGrid.Columns(objCol.Index).CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                Case 2
+                Case COL_TABLE_NAME
                     objCol.Width = objGr.MeasureString(strWk, Font).Width * 15
                     objGrid.Columns(objCol.Index).CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
                     objCol.SortMode = DataGridViewColumnSortMode.Automatic
 
-                Case 3
+                Case COL_INDEX_NAME
                     ' INDEX_NAME is shown only in index mode, while N_LIVE_TUP (index 8) is shown
                     ' only when bolModeIndex is False; the two modes swap these columns.
                     objCol.Visible = bolModeIndex
@@ -435,24 +435,24 @@ Partial Public Class frmMain
                     objCol.SortMode = DataGridViewColumnSortMode.Automatic
                     objGrid.Columns(objCol.Index).CellTemplate.Style.WrapMode = DataGridViewTriState.True
 
-                Case 4
+                Case COL_TABLE_PARTITION
                     objCol.Width = objGr.MeasureString(strWk, Font).Width * 7
                     objGrid.Columns(objCol.Index).CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
 
 
                 ' 数値--------------------------
-                Case 5, 6, 7, 8
+                Case COL_TOTAL_SIZE, COL_TOTAL_SIZE_PREV, COL_DIFF_SIZE, COL_N_LIVE_TUP
                     If bolModeIndex = False Then
-                        If objCol.Index = 8 Then
+                        If objCol.Index = COL_N_LIVE_TUP Then
                             objCol.Visible = True
                         End If
                     Else
-                        If objCol.Index = 8 Then
+                        If objCol.Index = COL_N_LIVE_TUP Then
                             objCol.Visible = False
                         End If
                     End If
 
-                    If objCol.Index = 7 Then
+                    If objCol.Index = COL_DIFF_SIZE Then
                         objCol.HeaderCell.Style.BackColor = Color.LightYellow
                     End If
 
@@ -462,7 +462,7 @@ Partial Public Class frmMain
                     ' For example, 1234.5 displays as "1,234.50".
                     objCol.DefaultCellStyle.Format = "#,0.00"
 
-                Case 9
+                Case COL_LAST_VACUUM
                     objCol.Width = objGr.MeasureString(strWk, Font).Width * 12
                     objGrid.Columns(objCol.Index).CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
@@ -472,7 +472,7 @@ Partial Public Class frmMain
 
         ' Freezing a column also freezes every column to its left, so Check, DATE and TABLE_NAME
         ' stay in view when scrolling sideways.
-        objGrid.Columns(2).Frozen = True
+        objGrid.Columns(COL_TABLE_NAME).Frozen = True
 
         ' The flag is cleared only after pending messages are processed, so events queued by the
         ' rebuild still see it set.

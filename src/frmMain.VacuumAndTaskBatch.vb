@@ -137,15 +137,15 @@ Partial Public Class frmMain
                 .WriteLine("REM Table Name : Newest : Previous : Diff Size")
 
                 For intRow = 0 To objGrid.Rows.Count - 1
-                    strNowTask = pIn2String(objGrid.Item(0, intRow).Value, False, "", False)
+                    strNowTask = pIn2String(objGrid.Item(COL_CHECK, intRow).Value, False, "", False)
                     If strNowTask = pMSG_MARK_CHECK Then
 
                         intCrCounter = intCrCounter + 1
 
-                        strTableName = pIn2String(objGrid.Item(2, intRow).Value, False, "", False)
-                        dblSize_Newest = pIn2Number(objGrid.Item(5, intRow).Value)
-                        dblSize_Previous = pIn2Number(objGrid.Item(6, intRow).Value)
-                        dblSize_Diff = pIn2Number(objGrid.Item(7, intRow).Value)
+                        strTableName = pIn2String(objGrid.Item(COL_TABLE_NAME, intRow).Value, False, "", False)
+                        dblSize_Newest = pIn2Number(objGrid.Item(COL_TOTAL_SIZE, intRow).Value)
+                        dblSize_Previous = pIn2Number(objGrid.Item(COL_TOTAL_SIZE_PREV, intRow).Value)
+                        dblSize_Diff = pIn2Number(objGrid.Item(COL_DIFF_SIZE, intRow).Value)
 
                         strNowTask = strTableName & " : " & pAddLeftSpace(dblSize_Newest.ToString("#,0"), 10) & _
                                                             " : " & pAddLeftSpace(dblSize_Previous.ToString("#,0"), 10) & _

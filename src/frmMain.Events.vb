@@ -480,7 +480,7 @@ cmdPostgreSQLConnect_Click_exit:
 #End Region  'アプリのパスを開く
 
 #Region " デバックボックスを閉じる "
-    Private Sub lstDbListL_DoubleClick(sender As Object, e As EventArgs) Handles lstDbList.DoubleClick
+    Private Sub lstDbList_DoubleClick(sender As Object, e As EventArgs) Handles lstDbList.DoubleClick
         If mbolShown = False Then
             Exit Sub
         End If
@@ -614,7 +614,7 @@ cmdPostgreSQLConnect_Click_exit:
 
     Private Sub ChkVACUUMtoGrid(ByVal bolAll As Boolean)
         Dim i As Integer = 0
-        Dim dbl実行日数 As Double = 0
+        Dim dbl差分の容量 As Double = 0
         Dim dblテーブルの容量 As Double = 0
         Dim intVacuum_Num As Integer = CInt(pIn2Number(txtVACUUM_Num.Text))
         Dim intVACCUM As Integer = 0
@@ -634,23 +634,23 @@ cmdPostgreSQLConnect_Click_exit:
             If strCHK = "-" Then
                 Continue For
             End If
-            ' Column 5 holds the table size and column 7 the day count. Tables of size zero are
-            ' never checked.
+            ' COL_TOTAL_SIZE holds the size and COL_DIFF_SIZE the growth since the previous
+            ' snapshot, both in MB. Tables of size zero are never checked.
             dblテーブルの容量 = pIn2Number(objGrid.Item(COL_TOTAL_SIZE, i).Value)
             If bolAll = True Then
                 ' 10000 is above the largest clamped threshold (9999), so with bolAll every row
                 ' not marked "-" and not of zero size is checked.
-                dbl実行日数 = 10000
+                dbl差分の容量 = 10000
             Else
-                dbl実行日数 = pIn2Number(objGrid.Item(COL_DIFF_SIZE, i).Value)
+                dbl差分の容量 = pIn2Number(objGrid.Item(COL_DIFF_SIZE, i).Value)
             End If
 
             If dblテーブルの容量 = 0 Then
                 strVACCUM = ""
             Else
-                ' For example, with a threshold of 100, a row of 150 days and size 12 is checked,
-                ' and a row of 99 days is cleared.
-                If dbl実行日数 < intVacuum_Num Then
+                ' For example, with a threshold of 100, a row that grew 150 MB and has size 12 is
+                ' checked, and a row that grew 99 MB is cleared.
+                If dbl差分の容量 < intVacuum_Num Then
                     strVACCUM = ""
                 Else
                     strVACCUM = pMSG_MARK_CHECK

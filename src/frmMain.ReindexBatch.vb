@@ -48,13 +48,13 @@ Partial Public Class frmMain
 
     Dim strMSG As String
 
-    Dim strSQL As String = ""
+    Dim strIndexName As String = ""
 
 
-    Dim strPrePostType As String = ""
-    Dim dblRelPages As Double = 0
-    Dim dblRelTuples As Double = 0
-    Dim dblDeadTup As Double = 0
+    Dim strTableName As String = ""
+    Dim dblSize_Newest As Double = 0
+    Dim dblSize_Previous As Double = 0
+    Dim dblSize_Diff As Double = 0
 
     Dim StreamWriter_clsOutput As StreamWriter = Nothing
     Dim blnStreamWriterOPEN_clsOutput As Boolean = False
@@ -186,25 +186,25 @@ Partial Public Class frmMain
 
         intREINDEX_Count = intREINDEX_Count + 1
 
-        strPrePostType = pIn2String(objGrid.Item(COL_TABLE_NAME, intRow).Value, False, "", False)
-        strSQL = pIn2String(objGrid.Item(COL_INDEX_NAME, intRow).Value, False, "", False)
-        dblRelPages = pIn2Number(objGrid.Item(COL_TOTAL_SIZE, intRow).Value)
-        dblRelTuples = pIn2Number(objGrid.Item(COL_TOTAL_SIZE_PREV, intRow).Value)
-        dblDeadTup = pIn2Number(objGrid.Item(COL_DIFF_SIZE, intRow).Value)
+        strTableName = pIn2String(objGrid.Item(COL_TABLE_NAME, intRow).Value, False, "", False)
+        strIndexName = pIn2String(objGrid.Item(COL_INDEX_NAME, intRow).Value, False, "", False)
+        dblSize_Newest = pIn2Number(objGrid.Item(COL_TOTAL_SIZE, intRow).Value)
+        dblSize_Previous = pIn2Number(objGrid.Item(COL_TOTAL_SIZE_PREV, intRow).Value)
+        dblSize_Diff = pIn2Number(objGrid.Item(COL_DIFF_SIZE, intRow).Value)
 
-        strChk = strPrePostType & " : " & pAddLeftSpace(dblRelPages.ToString("#,0"), 10) & " : " & pAddLeftSpace(dblRelTuples.ToString("#,0"), 10) & " : " & pAddLeftSpace(dblDeadTup.ToString("#,0"), 10)
+        strChk = strTableName & " : " & pAddLeftSpace(dblSize_Newest.ToString("#,0"), 10) & " : " & pAddLeftSpace(dblSize_Previous.ToString("#,0"), 10) & " : " & pAddLeftSpace(dblSize_Diff.ToString("#,0"), 10)
 
         StreamWriter_clsOutput.WriteLine("ECHO " & strChk & " >> %LOG_FILE% ")
 
-        strChk = "REINDEX INDEX " & strSQL
+        strChk = "REINDEX INDEX " & strIndexName
 
-        StreamWriter_clsOutput.WriteLine("ECHO " & strPrePostType & " : " & strChk)
-        StreamWriter_clsOutput.WriteLine("ECHO " & strPrePostType & " : " & strChk & "  : %DATE% %TIME% >> %LOG_FILE% ")
+        StreamWriter_clsOutput.WriteLine("ECHO " & strTableName & " : " & strChk)
+        StreamWriter_clsOutput.WriteLine("ECHO " & strTableName & " : " & strChk & "  : %DATE% %TIME% >> %LOG_FILE% ")
 
         StreamWriter_clsOutput.WriteLine("psql -h %HOST_NAME% -U %USER_NAME% -d %DB_NAME% -c """ & strChk & """  2>> %LOG_FILE%")
 
         StreamWriter_clsOutput.WriteLine("ECHO.")
-        StreamWriter_clsOutput.WriteLine("ECHO --^> " & strPrePostType & " : %DATE% %TIME% >> %LOG_FILE% ")
+        StreamWriter_clsOutput.WriteLine("ECHO --^> " & strTableName & " : %DATE% %TIME% >> %LOG_FILE% ")
         StreamWriter_clsOutput.WriteLine("ECHO. >> %LOG_FILE% ")
         StreamWriter_clsOutput.WriteLine("ECHO. >> %LOG_FILE% ")
 

@@ -473,9 +473,7 @@ cmdPostgreSQLConnect_Click_exit:
 
 #Region " アプリのパスを開く "
     Private Sub cmdOpenFolder_Click(sender As Object, e As EventArgs) Handles cmdOpenFolder.Click
-        Dim strPathKansi As String
-        strPathKansi = pGetAppPath()
-        pOpenExplorer(strPathKansi)
+        pOpenExplorer(pGetAppPath())
     End Sub
 #End Region  'アプリのパスを開く
 

@@ -307,9 +307,9 @@ Partial Public Class frmMain
                         objGrid(COL_N_LIVE_TUP, intRowCount).Value = basComm.pIn2Number(pNpgRds.Item("n_live_tup"))
                         objGrid(COL_LAST_VACUUM, intRowCount).Value = basComm.pIn2String(pNpgRds.Item("last_vacuum"), False, "yyyy/MM/dd HH:mm:ss", False)
                         'byteをメガバイトへ
-                        dblOneSize0 = CType(basComm.pIn2Number(pNpgRds.Item("total_size")) / 1048576, Double)
-                        dblOneSize = CType(basComm.pIn2Number(pNpgRds.Item("ptotal_size")) / 1048576, Double)
-                        dblSizeDiff = CType(basComm.pIn2Number(pNpgRds.Item("DIFF")) / 1048576, Double)
+                        dblOneSize0 = basComm.pIn2Number(pNpgRds.Item("total_size")) / 1048576
+                        dblOneSize = basComm.pIn2Number(pNpgRds.Item("ptotal_size")) / 1048576
+                        dblSizeDiff = basComm.pIn2Number(pNpgRds.Item("DIFF")) / 1048576
                         objGrid(COL_TOTAL_SIZE, intRowCount).Value = dblOneSize0
                         objGrid(COL_TOTAL_SIZE_PREV, intRowCount).Value = dblOneSize
                         objGrid(COL_DIFF_SIZE, intRowCount).Value = dblSizeDiff
@@ -629,9 +629,9 @@ Partial Public Class frmMain
                         End If
 
                         'byteをメガバイトへ
-                        dblOneSize0 = CType(basComm.pIn2Number(pNpgRds.Item("SIZE_BYTES")) / 1048576, Double)
-                        dblOneSize = CType(basComm.pIn2Number(pNpgRds.Item("pSIZE_BYTES")) / 1048576, Double)
-                        dblSizeDiff = CType(basComm.pIn2Number(pNpgRds.Item("DIFF")) / 1048576, Double)
+                        dblOneSize0 = basComm.pIn2Number(pNpgRds.Item("SIZE_BYTES")) / 1048576
+                        dblOneSize = basComm.pIn2Number(pNpgRds.Item("pSIZE_BYTES")) / 1048576
+                        dblSizeDiff = basComm.pIn2Number(pNpgRds.Item("DIFF")) / 1048576
                         objGrid(COL_TOTAL_SIZE, intRowCount).Value = dblOneSize0
                         objGrid(COL_TOTAL_SIZE_PREV, intRowCount).Value = dblOneSize
                         objGrid(COL_DIFF_SIZE, intRowCount).Value = dblSizeDiff

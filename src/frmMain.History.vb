@@ -3,18 +3,11 @@ Imports Npgsql
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-#Region "Form Parameters"
-
-#End Region
-
 #Region "Const"
     ''' <summary>
     ''' Row header numbers are padded to five digits, as in ROW_00042.
     ''' </summary>
     Private Const mFORMAT_NUM5 As String = "00000"
-#End Region
-
-#Region "Controls"
 #End Region
 
 #Region "NPGGet_HIS_PG_STAT_ALL_TABLES: Npgデータ読込"

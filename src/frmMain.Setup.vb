@@ -6,17 +6,6 @@ Imports Npgsql
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-#Region "グリッド関連（メニューセル）のイベントを発生させないようするためのフラグ"
-
-#End Region
-
-    '***** AutoRun *****************************************************
-
-
-#Region "PostgreSQL関連"
-    '----- DB関連 ---------------------------------------
-#End Region
-
     ''' <summary>
     ''' These texts are written to the per-user/DB file through the label text and compared on load,
     ''' so changing them stops saved "OK" states from showing as OK.

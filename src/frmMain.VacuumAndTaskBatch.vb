@@ -4,8 +4,6 @@ Option Explicit On
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    '自動実行モード
-
     '定数
 
     ' バッチファイル
